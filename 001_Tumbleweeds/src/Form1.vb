@@ -160,7 +160,8 @@ Public Class Form1
     Private Sub Config()
 
         MaxEmit = CType(Rkey.GetValue("emits", 50), Integer)
-        Prefrences.TrackBar1.Value = MaxEmit
+        Prefrences.TrackBar3.Value = MaxEmit
+        Prefrences.TrackBar1.Value = speed * -1
         CurMaxE = MaxEmit
         BackColor = Color.Black
         Swidth = SystemInformation.VirtualScreen.Width

@@ -185,7 +185,8 @@ Public Class Form1
 
 
         MaxEmit = CInt(Rkey.GetValue("emits", 50))
-        Prefrences.TrackBar1.Value = MaxEmit
+        Prefrences.TrackBar3.Value = MaxEmit
+        Prefrences.TrackBar1.Value = speed * -1
         CurMaxE = MaxEmit
 
         '/////FORM SETTING//////////////////////////////////////////////////////////
