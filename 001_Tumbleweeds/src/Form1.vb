@@ -232,7 +232,7 @@ Public Class Form1
         ' Random 32-bit colour. Pixel ignores the top byte, so only the low 24 bits show.
         Dim Erand As Integer = (Rng.Next(16, 256) << 24) + (Rng.Next(256) << 16) + (Rng.Next(256) << 8) + Rng.Next(256)
 
-        For prt = Emits(ems).PStart To Emits(ems).PEnd
+        For prt = Emits(ems).PStart To Emits(ems).PEnd - 1
             If mode Then
                 Emits(ems).Type = 1
                 Pspread = Rng.Next(100, 1000)
@@ -268,7 +268,7 @@ Public Class Form1
         Dim emt As Integer
 
 
-        For emt = 0 To CurMaxE
+        For emt = 0 To CurMaxE - 1
             Emits(emt).Rcenter += Emits(emt).Velocity
             ' Once an emitter passes the camera plane it restarts at its spawn point with a new
             ' speed and type and fresh particles.
@@ -392,7 +392,7 @@ Public Class Form1
 
     Public Sub MakeBMP()
         Dim rect As New Rectangle(0, 0, Swidth, Sheight)
-        Dim bmpData As BitmapData = bmp.LockBits(rect, ImageLockMode.ReadOnly, bmp.PixelFormat)
+        Dim bmpData As BitmapData = bmp.LockBits(rect, ImageLockMode.WriteOnly, bmp.PixelFormat)
 
         Marshal.Copy(Bigarray, 0, bmpData.Scan0, Size_array)
 

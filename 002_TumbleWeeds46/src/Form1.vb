@@ -248,7 +248,7 @@ Public Class Form1
         ' Fixed at 100 emitters, the size the arrays were built for, whatever MaxEmit is later set
         ' to.
         For i = 0 To 99
-            ' Each emitter owns the particle block PStart..PEnd, MaxPart slots wide.
+            ' Each emitter owns the MaxPart slots from PStart up to, not including, PEnd.
             Emits(i).PStart = i * MaxPart
             Emits(i).PEnd = Emits(i).PStart + MaxPart
             '///////////////////////////////////////////
@@ -276,7 +276,7 @@ Public Class Form1
         ' The top byte holds 16..255, but Pixel discards it.
         Dim col As Integer = (Rng.Next(16, 256) << 24) + (Rng.Next(256) << 16) + (Rng.Next(256) << 8) + Rng.Next(256)
         Dim pdx As Integer
-        For pdx = Emits(ems).PStart To Emits(ems).PEnd
+        For pdx = Emits(ems).PStart To Emits(ems).PEnd - 1
             ' While mode is on, every particle is forced to type 1 with a wide spread of 100..999.
             If mode Then
                 Emits(ems).Type = 1
@@ -305,7 +305,7 @@ Public Class Form1
 
     Sub Mover()
         Dim partcount As Integer
-        For partcount = 0 To CurMaxE
+        For partcount = 0 To CurMaxE - 1
 
             Emits(partcount).Rcenter += Emits(partcount).Velocity
             ' Once the emitter centre passes Z<1 it restarts at its spawn Location with a new
@@ -432,7 +432,7 @@ Public Class Form1
 
         Dim rect As New Rectangle(0, 0, Swidth, Sheight)
         ' Lock the bitmap's bits.  
-        Dim bmpData As System.Drawing.Imaging.BitmapData = bmp.LockBits(rect, Drawing.Imaging.ImageLockMode.ReadOnly, bmp.PixelFormat)
+        Dim bmpData As System.Drawing.Imaging.BitmapData = bmp.LockBits(rect, Drawing.Imaging.ImageLockMode.WriteOnly, bmp.PixelFormat)
         ' Get the address of the first line.
         Dim ptr As IntPtr = bmpData.Scan0
         ' Format32bppRgb uses one Int32 per pixel with stride Swidth*4, so the array maps row for
