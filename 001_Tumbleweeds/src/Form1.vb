@@ -128,18 +128,18 @@ Public Class Form1
         MakeBMP()
         D_speed.Stop()
 
-        Dim CurFPS As Double = D_speed.Elapsed.TotalMilliseconds
+        Dim Dtime As Double = D_speed.Elapsed.TotalMilliseconds
         ' The object count adapts to the measured work time: it grows while a frame takes under 29
         ' ms and shrinks above 31 ms, never below 15.
-        If CurMaxE < MaxEmit AndAlso CurFPS < 29 Then
+        If CurMaxE < MaxEmit AndAlso Dtime < 29 Then
             CurMaxE += 1
         End If
-        If CurMaxE > 15 AndAlso CurFPS > 31 Then
+        If CurMaxE > 15 AndAlso Dtime > 31 Then
             CurMaxE -= 1
         End If
 
         totpart = MaxPart * CurMaxE
-        Label1.Text = String.Format("Frame Time (ms): {0:n2}{1}Potential FPS: {2:n2}{3}{4} objects", CurFPS, vbCrLf, 1000 / CurFPS, vbCrLf, CurMaxE)
+        Label1.Text = String.Format("Frame Time (ms): {0:n2}{1}Potential FPS: {2:n2}{3}{4} objects", Dtime, vbCrLf, 1000 / Dtime, vbCrLf, CurMaxE)
         D_speed.Reset()
         AddHandler picbox.Click, AddressOf Form1_Click
     End Sub

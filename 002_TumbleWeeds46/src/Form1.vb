@@ -51,22 +51,22 @@ Public Class Form1
     End Structure
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
-        Dim c() As String = New String(10) {}
+        Dim RunMode() As String = New String(10) {}
         Dim Visapp As Boolean = False
 
-        c = Environment.GetCommandLineArgs()
+        RunMode = Environment.GetCommandLineArgs()
 
-        If c.Length > 1 Then
-            If InStr(c(1), "c") > 0 Then
+        If RunMode.Length > 1 Then
+            If InStr(RunMode(1), "c") > 0 Then
                 Visapp = True
             End If
 
-            If InStr(c(1), "p") > 0 Then
+            If InStr(RunMode(1), "p") > 0 Then
                 End
             End If
 
             ' Checked after "c", so an argument containing both runs as the screensaver.
-            If InStr(c(1), "s") > 0 Then
+            If InStr(RunMode(1), "s") > 0 Then
                 Visapp = False
 
             End If
@@ -75,7 +75,7 @@ Public Class Form1
             Visapp = True
         End If
 
-        Array.Clear(c, 0, c.Length)
+        Array.Clear(RunMode, 0, RunMode.Length)
 
         If Visapp = False Then
             CheckBox1.Checked = False
@@ -304,23 +304,23 @@ Public Class Form1
     End Function
 
     Sub Mover()
-        Dim partcount As Integer
-        For partcount = 0 To CurMaxE - 1
+        Dim emt As Integer
+        For emt = 0 To CurMaxE - 1
 
-            Emits(partcount).Rcenter += Emits(partcount).Velocity
+            Emits(emt).Rcenter += Emits(emt).Velocity
             ' Once the emitter centre passes Z<1 it restarts at its spawn Location with a new
             ' velocity and type, and its particles are rebuilt.
-            If Emits(partcount).Rcenter.Z < 1 Then
+            If Emits(emt).Rcenter.Z < 1 Then
                 Dim dz As Integer = Rng.Next(-2000 + speed, -250 + speed)
-                Emits(partcount).Velocity = New Vector3(Rng.Next(-15, +16), Rng.Next(-15, +16), Rng.Next(dz * 3, dz))
-                Emits(partcount).Rcenter = Emits(partcount).Location
+                Emits(emt).Velocity = New Vector3(Rng.Next(-15, +16), Rng.Next(-15, +16), Rng.Next(dz * 3, dz))
+                Emits(emt).Rcenter = Emits(emt).Location
 
-                Emits(partcount).Type = Rng.Next(3)
-                Make_Particle(partcount)
+                Emits(emt).Type = Rng.Next(3)
+                Make_Particle(emt)
             End If
 
             ' Copied so the lambda reads a fixed emitter index rather than the loop variable.
-            Dim em As Integer = partcount
+            Dim em As Integer = emt
             Parallel.For(Emits(em).PStart, Emits(em).PEnd, Sub(prt As Integer)
                                                                Particles(prt).Location += Emits(em).Velocity
                                                                Particles(prt).Location += Particles(prt).Velocity
@@ -402,20 +402,20 @@ Public Class Form1
     End Function
 
     Sub Circles(xpos As Integer, ypos As Integer, radius As Integer, tc As Integer)
-        Dim iy, tmp As Integer
+        Dim ix, tmp As Integer
         ' Any disc that touches or crosses an edge is skipped whole. This keeps every computed
         ' index inside Bigarray.
         If (xpos + radius >= Swidth) Or (xpos - radius <= 0) Then Exit Sub
         If (ypos + radius >= Sheight) Or (ypos - radius <= 0) Then Exit Sub
-        For iy = -radius To radius
-            tmp = CInt(Int(Math.Sqrt((radius * radius) - (iy * iy))))
-            Dim ix As Integer
+        For ix = -radius To radius
+            tmp = CInt(Int(Math.Sqrt((radius * radius) - (ix * ix))))
+            Dim iy As Integer
             Dim location As Integer
-            For ix = -tmp To tmp
-                location = iy + xpos + ((ix + ypos) * Swidth)
+            For iy = -tmp To tmp
+                location = ix + xpos + ((iy + ypos) * Swidth)
                 Pixel(location, tc)
             Next
-        Next iy
+        Next ix
     End Sub
 
     Sub Pixel(location As Integer, tcol As Integer) 'This is REALLY SLOW!!!
