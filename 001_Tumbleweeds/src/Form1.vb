@@ -50,7 +50,7 @@ Public Class Form1
         Dim PEnd As Integer
     End Structure
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim RunMode(10) As String
+        Dim RunMode() As String
         Dim configmode As Boolean = False
 
         RunMode = Environment.GetCommandLineArgs()
@@ -100,11 +100,11 @@ Public Class Form1
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         Dim pnt As Point
 
-        pnt = New Point(Cursor.Position)
+        pnt = Cursor.Position
         If Not CheckBox1.Checked Then
             ' Moving the mouse more than 10 pixels in either axis between ticks ends the saver.
             ' Smaller drift only updates the reference point.
-            If Math.Abs(CType(Mousey.X, Integer) - CType(pnt.X, Integer)) > 10 OrElse Math.Abs(CType(Mousey.Y, Integer) - CType(pnt.Y, Integer)) > 10 Then
+            If Math.Abs(Mousey.X - pnt.X) > 10 OrElse Math.Abs(Mousey.Y - pnt.Y) > 10 Then
                 Ender()
             Else
                 Mousey = pnt
@@ -183,7 +183,7 @@ Public Class Form1
         screencenter.Y = Sheight >> 1
 
         screencenter.Z = 2000
-        cam = New Vector3(CType(Swidth >> 1, Single), Sheight >> 1, 2000)
+        cam = New Vector3(Swidth >> 1, Sheight >> 1, 2000)
         camtarget = cam
 
         picbox.Top = 0
@@ -214,7 +214,7 @@ Public Class Form1
             Emits(emt).Velocity = New Vector3(Rng.Next(-15, 16), Rng.Next(-15, 16), Rng.Next(spdmod * 2, spdmod))
             Emits(emt).Type = Rng.Next(3)
             ' The per-tick turn on each axis is from 0 up to 0.05 radians.
-            Emits(emt).Angle = New Vector3(CType(Rng.NextDouble() Mod 0.05, Single), CType(Rng.NextDouble() Mod 0.05, Single), CType(Rng.NextDouble() Mod 0.05, Single))
+            Emits(emt).Angle = New Vector3(Rng.NextDouble() Mod 0.05, Rng.NextDouble() Mod 0.05, Rng.NextDouble() Mod 0.05)
             If Rng.Next(2) = 1 Then
                 Emits(emt).Angle *= -1
             End If
@@ -228,7 +228,6 @@ Public Class Form1
     End Sub
 
     Public Function Make_Particle(ems As Integer) As Integer
-        Dim r, g, b As Integer
         ' Random 32-bit colour. Pixel ignores the top byte, so only the low 24 bits show.
         Dim Erand As Integer = (Rng.Next(16, 256) << 24) + (Rng.Next(256) << 16) + (Rng.Next(256) << 8) + Rng.Next(256)
 
@@ -248,10 +247,7 @@ Public Class Form1
                     If mode Then
                         ' In burst mode the top byte is dropped by Pixel, so the colour is the
                         ' grey level 32 + ems in each channel, e.g. 42 for emitter 10.
-                        r = (128 + ems) << 24
-                        g = (32 + ems) << 16
-                        b = (32 + ems) << 8
-                        Erand = r + g + b + ems + 32
+                        Erand = ((128 + ems) << 24) + ((32 + ems) << 16) + ((32 + ems) << 8) + ems + 32
                     End If
 
                 Case Else
@@ -383,7 +379,7 @@ Public Class Form1
         ' Red and blue are blended together and green separately, so the 8-bit gaps keep channels
         ' from carrying into each other. Result is src + (dst - src) * Blendv / 256: Blendv 160,
         ' red 255 over black gives 255 - 160 = 95. The top byte is dropped.
-        tr = CType(CType(tr, Long) + ((((Bigarray(location) And &HFF00FF) - tr) * Blendv) >> 8), UInteger)
+        tr = CType(tr + ((((Bigarray(location) And &HFF00FF) - tr) * Blendv) >> 8), UInteger)
         tg = tg + ((((Bigarray(location) And &HFF00) - tg) * Blendv) >> 8)
         Bigarray(location) = CInt((tr And &HFF00FFUL) Or (tg And &HFF00))
 
@@ -443,8 +439,8 @@ Public Class Form1
         ' within a third of the half-screen from centre. Otherwise the camera closes 1% of the gap
         ' each tick.
         If Math.Abs(cam.X - camtarget.X) < 32 AndAlso Math.Abs(cam.Y - camtarget.Y) < 32 Then
-            camtarget.X = screencenter.X + Rng.Next(CType(-screencenter.X \ 3, Integer), CType(screencenter.X \ 3, Integer))
-            camtarget.Y = screencenter.Y + Rng.Next(CType(-screencenter.Y \ 3, Integer), CType(screencenter.Y \ 3, Integer))
+            camtarget.X = screencenter.X + Rng.Next(-screencenter.X \ 3, screencenter.X \ 3)
+            camtarget.Y = screencenter.Y + Rng.Next(-screencenter.Y \ 3, screencenter.Y \ 3)
         Else
             cam = Vector3.Lerp(cam, camtarget, 0.01)
         End If

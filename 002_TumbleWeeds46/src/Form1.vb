@@ -51,7 +51,7 @@ Public Class Form1
     End Structure
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
-        Dim RunMode() As String = New String(10) {}
+        Dim RunMode() As String
         Dim Visapp As Boolean = False
 
         RunMode = Environment.GetCommandLineArgs()
@@ -110,7 +110,7 @@ Public Class Form1
     Dim Mousey As Point
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        Dim nwMousey As New Point(Cursor.Position)
+        Dim nwMousey As Point = Cursor.Position
         '////CONFIG///////////////////////////////////////////////////////////////////
 
         If CheckBox1.Checked = False Then
@@ -207,13 +207,13 @@ Public Class Form1
 
         Size_array = (Swidth * Sheight)
         Array.Resize(Bigarray, Size_array) 'Damn this is fast
-        screencenter.X = CInt(Swidth) >> 1
-        screencenter.Y = CInt(Sheight) >> 1
+        screencenter.X = Swidth >> 1
+        screencenter.Y = Sheight >> 1
 
         ' The camera's Z doubles as the viewing distance in Perspective.
         screencenter.Z = 2000
-        cam.X = CInt(Swidth) >> 1
-        cam.Y = CInt(Sheight) >> 1
+        cam.X = Swidth >> 1
+        cam.Y = Sheight >> 1
         cam.Z = 2000
 
         camtarget = cam
@@ -319,20 +319,18 @@ Public Class Form1
                 Make_Particle(emt)
             End If
 
-            ' Copied so the lambda reads a fixed emitter index rather than the loop variable.
-            Dim em As Integer = emt
-            Parallel.For(Emits(em).PStart, Emits(em).PEnd, Sub(prt As Integer)
-                                                               Particles(prt).Location += Emits(em).Velocity
-                                                               Particles(prt).Location += Particles(prt).Velocity
-                                                               ' Each tick rotates particles about the moving
-                                                               ' emitter centre by Angle, so Angle is a per-tick
-                                                               ' increment.
-                                                               Particles(prt).Location = Rotate_point(Particles(prt).Location, Emits(em).Rcenter, Emits(em).Angle)
-                                                               Particles(prt).Velocity = Rotate_point(Particles(prt).Velocity, New Vector3(0, 0, 0), Emits(em).Angle)
-                                                               If mode Then
-                                                                   Particles(prt).Velocity *= 0.95F
-                                                               End If
-                                                           End Sub)
+            Parallel.For(Emits(emt).PStart, Emits(emt).PEnd, Sub(prt As Integer)
+                                                                 Particles(prt).Location += Emits(emt).Velocity
+                                                                 Particles(prt).Location += Particles(prt).Velocity
+                                                                 ' Each tick rotates particles about the moving
+                                                                 ' emitter centre by Angle, so Angle is a per-tick
+                                                                 ' increment.
+                                                                 Particles(prt).Location = Rotate_point(Particles(prt).Location, Emits(emt).Rcenter, Emits(emt).Angle)
+                                                                 Particles(prt).Velocity = Rotate_point(Particles(prt).Velocity, New Vector3(0, 0, 0), Emits(emt).Angle)
+                                                                 If mode Then
+                                                                     Particles(prt).Velocity *= 0.95F
+                                                                 End If
+                                                             End Sub)
         Next
 
     End Sub
@@ -380,7 +378,7 @@ Public Class Form1
                                          ' down to 0 in steps of 2, so the centre is blended more
                                          ' times than the edge. A radius below 0 draws nothing.
                                          For index = CInt(temloc.X - temploc1.X) To 0 Step -2
-                                             Circles(CInt(temloc.X), CInt(temloc.Y), index, CInt(Particles(pt).Colour))
+                                             Circles(CInt(temloc.X), CInt(temloc.Y), index, Particles(pt).Colour)
                                          Next index
                                      End If
                                  End Sub)
@@ -441,7 +439,7 @@ Public Class Form1
         '  copy to the pointer!
         bmp.UnlockBits(bmpData)
 
-        picbox.Image = DirectCast(bmp, Image)
+        picbox.Image = bmp
         ' Cleared after the copy so every frame starts black.
         Array.Clear(Bigarray, 0, Size_array)
     End Sub
