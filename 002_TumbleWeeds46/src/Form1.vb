@@ -285,16 +285,15 @@ Public Class Form1
                 Pspread = 40
             End If
             Select Case Emits(ems).Type
-                Case 0 To 0
-                    Particles(pdx).Velocity = RandValue_Sphere1(New Vector3(0, 0, 0), Pspread)
-                Case 1 To 1
-                    Particles(pdx).Velocity = RandValue_Sphere2(New Vector3(0, 0, 0), Pspread)
+                Case 0
+                    Particles(pdx).Velocity = RandValue_Sphere1(Vector3.Zero, Pspread)
+                Case 1
+                    Particles(pdx).Velocity = RandValue_Sphere2(Vector3.Zero, Pspread)
                     If mode Then
                         col = (128 + ems << 24) + (32 + ems << 16) + (32 + ems << 8) + (ems + 32) 'The square makes this pretty dirty raw
                     End If
-                    Exit Select
                 Case Else
-                    Particles(pdx).Velocity = RandValue_Cube(New Vector3(0, 0, 0), Pspread)
+                    Particles(pdx).Velocity = RandValue_Cube(Vector3.Zero, Pspread)
             End Select
             Particles(pdx).Location = Emits(ems).Location + Particles(pdx).Velocity
             Particles(pdx).Size = Rng.Next(8, 65)
@@ -326,7 +325,7 @@ Public Class Form1
                                                                  ' emitter centre by Angle, so Angle is a per-tick
                                                                  ' increment.
                                                                  Particles(prt).Location = Rotate_point(Particles(prt).Location, Emits(emt).Rcenter, Emits(emt).Angle)
-                                                                 Particles(prt).Velocity = Rotate_point(Particles(prt).Velocity, New Vector3(0, 0, 0), Emits(emt).Angle)
+                                                                 Particles(prt).Velocity = Rotate_point(Particles(prt).Velocity, Vector3.Zero, Emits(emt).Angle)
                                                                  If mode Then
                                                                      Particles(prt).Velocity *= 0.95F
                                                                  End If
